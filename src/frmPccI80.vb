@@ -2482,9 +2482,12 @@ Public Class frmPccI80
                 Next
 
                 ' 寫入檔案
+                Dim SaveFilePathPDF As String = SystemPath & "\i80pdf"
+                If Not System.IO.Directory.Exists(SaveFilePathPDF) Then
+                    My.Computer.FileSystem.CreateDirectory(SaveFilePathPDF)
+                End If
                 Dim fs As New FileStream(SystemPath & "\i80pdf\NewExcel_i80.xls", FileMode.Create)
-                ' The FileStream above overwrites NewExcel_i80.xls. It needs the i80pdf folder to
-                ' exist already, because this path does not create it.
+                ' The FileStream above overwrites NewExcel_i80.xls.
                 hssfworkbook.Write(fs)
                 hssfworkbook = Nothing
                 fs.Close()

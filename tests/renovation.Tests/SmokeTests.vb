@@ -1,0 +1,7 @@
+Public Class SmokeTests
+    <Fact>
+    Public Sub Runs()
+        Dim f As New renovation.frmPccI30
+        Assert.NotNull(f)
+    End Sub
+End Class
