@@ -97,13 +97,12 @@ Public Class Report
         Dim width = CInt(Math.Ceiling(pages.Max(Function(p) p.Width) * scale))
         Dim height = CInt(Math.Ceiling(pages.Sum(Function(p) p.Height) * scale))
         Using image As New Bitmap(width, height), g = Graphics.FromImage(image)
-            image.SetResolution(export1.Resolution, export1.Resolution)
             g.Clear(Color.White)
             g.TextRenderingHint = Drawing.Text.TextRenderingHint.AntiAlias
             Dim offset As Single = 0
             For Each page In pages
                 For Each placed In page.Texts
-                    Using font As New Font("WenQuanYi Zen Hei", placed.FontSize, If(placed.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Point)
+                    Using font As New Font("WenQuanYi Zen Hei", placed.FontSize * export1.Resolution / 72, If(placed.Bold, FontStyle.Bold, FontStyle.Regular), GraphicsUnit.Pixel)
                         Dim box = placed.Bounds
                         g.DrawString(placed.Text, font, Brushes.Black, New RectangleF(box.X * scale, (box.Y + offset) * scale, box.Width * scale, box.Height * scale))
                     End Using
