@@ -193,7 +193,7 @@ Public Class frmPccI80
             Dim ds2 As New DataSet()
             ds2.Tables.Add(PrintTableWork_BMSBLDD)
             report1.RegisterData(ds2)
-            report1.GetDataSource("BMSBLD_BLK_i80_A0").Enabled = True
+            report1.GetDataSource("BMSBLDD_i80_A0").Enabled = True
 
             Dim ds3 As New DataSet()
             ds3.Tables.Add(PrintTableWork_BMSBLD_BLK)
@@ -1338,7 +1338,7 @@ Public Class frmPccI80
                 ' area and the number, without zero padding. Word "X", area "A", number "12" and
                 ' NO1 "3" give "X字第A12-3號".
                 If row.Item("COM_ID_NO1").ToString().Equals("") Then
-                    fsetBMSP0102Data.FBMSP02_COM_ID_WORD_DESC = fsetBMSP0102Data.FBMSP02_COM_ID_WORD_DESC & "字第" & row.Item("COM_ID_AREA").ToString() & row.Item("COM_ID_NO").ToString()
+                    fsetBMSP0102Data.FBMSP02_COM_ID_WORD_DESC = fsetBMSP0102Data.FBMSP02_COM_ID_WORD_DESC & "字第" & row.Item("COM_ID_AREA").ToString() & row.Item("COM_ID_NO").ToString() & "號"
                 Else
                     fsetBMSP0102Data.FBMSP02_COM_ID_WORD_DESC = fsetBMSP0102Data.FBMSP02_COM_ID_WORD_DESC & "字第" & row.Item("COM_ID_AREA").ToString() & row.Item("COM_ID_NO").ToString() & "-" & row.Item("COM_ID_NO1").ToString() & "號"
                 End If
@@ -1702,10 +1702,10 @@ Public Class frmPccI80
             fsetBMSSTAIRData.BMSSTAIR_STORY_AREA_TEAR = row.Item("STORY_AREA_TEAR").ToString()
             fsetBMSSTAIRData.BMSSTAIR_STORY_HEIGHT_TEAR = row.Item("STORY_HEIGHT_TEAR").ToString()
 
-            ' Only the first eight columns are filled. The three STORY_*_TEAR columns stay DBNull
-            ' in this table.
+            ' The three TEAR values follow in the table's column order: code, height, area.
             MyTable.Rows.Add(New Object() {fsetBMSSTAIRData.FBMSSTAIR_INDEX_KEY, fsetBMSSTAIRData.FBMSSTAIR_STORY_CODE, fsetBMSSTAIRData.FBMSSTAIR_STORY_ARCE_OLD, fsetBMSSTAIRData.FBMSSTAIR_USAGE_CODE1_DESC_OLD,
-                                           fsetBMSSTAIRData.FBMSSTAIR_USAGE_CODE1_OLD, fsetBMSSTAIRData.FBMSSTAIR_STORY_AREA, fsetBMSSTAIRData.FBMSSTAIR_USAGE_CODE1_DESC, fsetBMSSTAIRData.FBMSSTAIR_USAGE_CODE1})
+                                           fsetBMSSTAIRData.FBMSSTAIR_USAGE_CODE1_OLD, fsetBMSSTAIRData.FBMSSTAIR_STORY_AREA, fsetBMSSTAIRData.FBMSSTAIR_USAGE_CODE1_DESC, fsetBMSSTAIRData.FBMSSTAIR_USAGE_CODE1,
+                                           fsetBMSSTAIRData.BMSSTAIR_STORY_CODE_TEAR, fsetBMSSTAIRData.BMSSTAIR_STORY_HEIGHT_TEAR, fsetBMSSTAIRData.BMSSTAIR_STORY_AREA_TEAR})
         Next
         connectionA1.Close()
 
