@@ -9,7 +9,7 @@ export PATH="$here/stubs:$PATH"
 port=${DOCIMP_PORT:-8731}
 listening() { (exec 3<>"/dev/tcp/127.0.0.1/$port") 2>/dev/null; }
 if ! listening; then
-  nohup mono "$here/stubs/DocImp/bin/Debug/net48/DocImp.exe" "$port" "$here/src/bin/Debug/net48/docimp" >/dev/null 2>&1 &
+  nohup mono "$here/stubs/DocImp/bin/Debug/net48/DocImp.exe" "$port" "$here/src/bin/Debug/net48/docimp" </dev/null >/dev/null 2>&1 &
   for _ in $(seq 100); do listening && break; sleep 0.1; done
 fi
 export http_proxy="http://127.0.0.1:$port"
