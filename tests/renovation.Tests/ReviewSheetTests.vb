@@ -39,6 +39,16 @@ Public Class ReviewSheetTests
         Return New renovation.frmPccI40
     End Function
 
+    ''' <summary>A form whose folder is a temporary one holding only the given data file.</summary>
+    Private Shared Function FormReading(ByVal form As String, ByVal dataFile As String, ByVal content As String) As Form
+        Dim folder = Path.Combine(Path.GetTempPath(), "renovation-" & Guid.NewGuid().ToString("N"))
+        Directory.CreateDirectory(folder)
+        File.WriteAllText(Path.Combine(folder, dataFile), content)
+        Dim sheetForm = NewForm(form)
+        SetField(sheetForm, "SystemPath", folder)
+        Return sheetForm
+    End Function
+
     <Theory>
     <InlineData("I30", "sampleSelfTest_i30", "i30pdf\sampleSelfTest_i30.png")>
     <InlineData("I40", "sampleSelfTest_I40", "I40pdf\sampleSelfTest_I40.png")>
@@ -68,10 +78,7 @@ Public Class ReviewSheetTests
     <InlineData("I30", "sampleSelfTest_i30_D.txt")>
     <InlineData("I40", "sampleSelfTest_I40_D.txt")>
     Public Sub MarksFollowTheAnswers(ByVal form As String, ByVal dataFile As String)
-        Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "renovation-" & form)).FullName
-        File.WriteAllText(Path.Combine(folder, dataFile), Encode(DataJson("L_2=N", "L_3=y", "L_4=-", "C_2=N", "C_3=?", "C_5=", "Check_YN=N")))
-        Using sheetForm = NewForm(form)
-            SetField(sheetForm, "SystemPath", folder)
+        Using sheetForm = FormReading(form, dataFile, Encode(DataJson("L_2=N", "L_3=y", "L_4=-", "C_2=N", "C_3=?", "C_5=", "Check_YN=N")))
             Dim row = CType(sheetForm.GetType().GetMethod("PrintWork", {GetType(DataGridView).MakeByRefType()}).Invoke(sheetForm, {Nothing}), DataTable).Rows(0)
             ' Y, N and anything else, a missing key too, put the V in the _Y, _N and _NN columns.
             Assert.Equal({"V", "", ""}, {row("CODE_L1_Y"), row("CODE_L1_N"), row("CODE_L1_NN")})
@@ -89,10 +96,7 @@ Public Class ReviewSheetTests
     <InlineData("I30", "sampleSelfTest_i30_D.txt")>
     <InlineData("I40", "sampleSelfTest_I40_D.txt")>
     Public Sub ADataFileOfAEqualsIsNoData(ByVal form As String, ByVal dataFile As String)
-        Dim folder = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "renovation-" & form)).FullName
-        File.WriteAllText(Path.Combine(folder, dataFile), "A===")
-        Using sheetForm = NewForm(form)
-            SetField(sheetForm, "SystemPath", folder)
+        Using sheetForm = FormReading(form, dataFile, "A===")
             Dim table As Object = Nothing
             Dim dialogs = AnswerDialogs(Sub() table = sheetForm.GetType().GetMethod("PrintWork", {GetType(DataGridView).MakeByRefType()}).Invoke(sheetForm, {Nothing}))
             Assert.Null(table)

@@ -7,7 +7,7 @@
 Public Module TestSupport
     Public ReadOnly RepoRoot As String = FindRoot()
     Public ReadOnly ProgramDir As String = Path.Combine(RepoRoot, "src", "bin", "Debug", "net48")
-    Public Const DocImpPort As Integer = 8731
+    Public ReadOnly DocImpPort As String = If(Environment.GetEnvironmentVariable("DOCIMP_PORT"), "8731")
 
     Public Class Run
         Public Ended As Boolean

@@ -7,6 +7,11 @@ Public Class WorkbookTests
         File.WriteAllText(Path.Combine(ProgramDir, name), content, Text.Encoding.Default)
     End Sub
 
+    Private Shared Sub EmptyOutputFolder(ByVal folder As String)
+        Directory.CreateDirectory(Path.Combine(ProgramDir, folder))
+        Array.ForEach(Directory.GetFiles(Path.Combine(ProgramDir, folder)), AddressOf File.Delete)
+    End Sub
+
     ''' <summary>The first sheet's rows, each as the text of its cells.</summary>
     Private Shared Function ReadSheet(ByVal workbook As String) As List(Of String())
         Using stream As New FileStream(workbook, FileMode.Open, FileAccess.Read)
@@ -48,8 +53,7 @@ Public Class WorkbookTests
     <InlineData("I30", "sampleSelfTest_i30.txt", "i30pdf")>
     <InlineData("I40", "sampleSelfTest_I40.txt", "I40pdf")>
     Public Sub AnotherModeClosesWithoutOutput(ByVal form As String, ByVal request As String, ByVal folder As String)
-        Directory.CreateDirectory(Path.Combine(ProgramDir, folder))
-        Array.ForEach(Directory.GetFiles(Path.Combine(ProgramDir, folder)), AddressOf File.Delete)
+        EmptyOutputFolder(folder)
         WriteInput(request, "3/王大明/新北市板橋區/K001/A")
         Dim run = RunProgram(60, form)
         Assert.True(run.Ended, run.Output)
@@ -61,8 +65,7 @@ Public Class WorkbookTests
     <InlineData("I30", "sampleSelfTest_i30.txt", "i30pdf")>
     <InlineData("I40", "sampleSelfTest_I40.txt", "I40pdf")>
     Public Sub ARequestOfFewerThanFiveFieldsShowsItsErrorAndWritesNothing(ByVal form As String, ByVal request As String, ByVal folder As String)
-        Directory.CreateDirectory(Path.Combine(ProgramDir, folder))
-        Array.ForEach(Directory.GetFiles(Path.Combine(ProgramDir, folder)), AddressOf File.Delete)
+        EmptyOutputFolder(folder)
         WriteInput(request, "1/王大明/新北市板橋區")
         ' The error skips the form's Close, so the form stays open once the message is answered.
         Dim run = RunProgram(8, form)
