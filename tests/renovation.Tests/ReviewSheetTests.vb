@@ -49,6 +49,11 @@ Public Class ReviewSheetTests
         Return sheetForm
     End Function
 
+    ''' <summary>The form's Public PrintWork(DataGridView), the review-sheet overload beside PrintWork(Integer).</summary>
+    Private Shared Function PrintReviewTable(ByVal sheetForm As Form) As DataTable
+        Return CType(sheetForm.GetType().GetMethod("PrintWork", {GetType(DataGridView).MakeByRefType()}).Invoke(sheetForm, {Nothing}), DataTable)
+    End Function
+
     <Theory>
     <InlineData("I30", "sampleSelfTest_i30", "i30pdf\sampleSelfTest_i30.png")>
     <InlineData("I40", "sampleSelfTest_I40", "I40pdf\sampleSelfTest_I40.png")>
@@ -79,7 +84,7 @@ Public Class ReviewSheetTests
     <InlineData("I40", "sampleSelfTest_I40_D.txt")>
     Public Sub MarksFollowTheAnswers(ByVal form As String, ByVal dataFile As String)
         Using sheetForm = FormReading(form, dataFile, Encode(DataJson("L_2=N", "L_3=y", "L_4=-", "C_2=N", "C_3=?", "C_5=", "Check_YN=N")))
-            Dim row = CType(sheetForm.GetType().GetMethod("PrintWork", {GetType(DataGridView).MakeByRefType()}).Invoke(sheetForm, {Nothing}), DataTable).Rows(0)
+            Dim row = PrintReviewTable(sheetForm).Rows(0)
             ' Y, N and anything else, a missing key too, put the V in the _Y, _N and _NN columns.
             Assert.Equal({"V", "", ""}, {row("CODE_L1_Y"), row("CODE_L1_N"), row("CODE_L1_NN")})
             Assert.Equal({"", "V", ""}, {row("CODE_L2_Y"), row("CODE_L2_N"), row("CODE_L2_NN")})
@@ -97,8 +102,8 @@ Public Class ReviewSheetTests
     <InlineData("I40", "sampleSelfTest_I40_D.txt")>
     Public Sub ADataFileOfAEqualsIsNoData(ByVal form As String, ByVal dataFile As String)
         Using sheetForm = FormReading(form, dataFile, "A===")
-            Dim table As Object = Nothing
-            Dim dialogs = AnswerDialogs(Sub() table = sheetForm.GetType().GetMethod("PrintWork", {GetType(DataGridView).MakeByRefType()}).Invoke(sheetForm, {Nothing}))
+            Dim table As DataTable = Nothing
+            Dim dialogs = AnswerDialogs(Sub() table = PrintReviewTable(sheetForm))
             Assert.Null(table)
             Assert.Equal(1, dialogs)
         End Using
