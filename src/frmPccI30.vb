@@ -178,13 +178,15 @@ Public Class frmPccI30
     End Sub
 
     ''' <summary>
-    ''' For any value other than "Y" or "N", the output keeps what it held before the call.
+    ''' For any value other than "Y" or "N", the output is cleared, so no mark is shown.
     ''' </summary>
     Private Sub Get_C(ByVal sMO As String, ByRef sMO1 As String)
         If sMO = "Y" Then
             sMO1 = "■"
         ElseIf sMO = "N" Then
             sMO1 = "□"
+        Else
+            sMO1 = ""
         End If
 
     End Sub
@@ -330,6 +332,7 @@ Public Class frmPccI30
             While Not sr.EndOfStream
                 Files &= sr.ReadLine
             End While
+            sr.Close()
 
             Dim newFolder = SystemPath & "\i30pdf"
             If Not IO.Directory.Exists(newFolder) Then
@@ -353,9 +356,10 @@ Public Class frmPccI30
                 Button1_Click(Nothing, Nothing)
             ElseIf s_0 = "2" Then
                 ' The barcode must be fetched before Button2_Click runs. SetJOSNDataGrid_CLSWork_T
-                ' copies code1128 into the CODE392 column while it builds the row.
+                ' copies code1128 into the CODE392 column while it builds the row. A failed call
+                ' returns Nothing after its message, and then no sheet is made.
                 code1128 = GetCODE128()
-                Button2_Click(Nothing, Nothing)
+                If code1128 IsNot Nothing Then Button2_Click(Nothing, Nothing)
             End If
 
             Me.Close()
@@ -390,7 +394,7 @@ Public Class frmPccI30
 
             ' Closing the form does not stop this handler. Shell still opens the PNG afterwards.
             Me.Close()
-            Shell("explorer " & SystemPath & "\i30pdf\sampleSelfTest_i30.png", AppWinStyle.NormalFocus)
+            Shell("explorer """ & SystemPath & "\i30pdf\sampleSelfTest_i30.png""", AppWinStyle.NormalFocus)
 
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
@@ -878,6 +882,7 @@ Public Class frmPccI30
         While Not sr.EndOfStream
             Files &= sr.ReadLine
         End While
+        sr.Close()
 
         Dim MyRow As DataRow
         Dim mS_1, mS_2, mS_3 As String
@@ -1142,6 +1147,7 @@ Public Class frmPccI30
             While Not sr.EndOfStream
                 Files &= sr.ReadLine
             End While
+            sr.Close()
 
             Dim wc As System.Net.WebClient = New System.Net.WebClient
             ' The file text is Base64 and can contain '+', '/' and '=', so it must be URL-encoded;
@@ -1149,6 +1155,7 @@ Public Class frmPccI30
             ' must already be valid in a query string.
             Dim sUri As String = "http://building-apply.publicwork.ntpc.gov.tw/docupload/docimp?index_key=" & s_3 & "&datatext=" & HttpUtility.UrlEncode(Files) & "&arccheck=" & s_4
             Dim bytes() As Byte = wc.DownloadData(sUri)
+            wc.Dispose()
             ' The whole response body, decoded as UTF-8, becomes the barcode value. It lands in
             ' CODE392, whose MaxLength is 20, so a longer reply throws when the row is filled.
             Dim s As String = System.Text.Encoding.GetEncoding("UTF-8").GetString(bytes, 0, bytes.Length)

@@ -170,6 +170,7 @@ Public Class frmPccI40
             Do Until myReader.EndOfStream = True
                 s_all = s_all + myReader.ReadLine()
             Loop
+            myReader.Close()
             '======================圖檔輸出地=========================
             Dim sPathllF As String = SystemPath & "\I40pdf"
             ' Both branches write into I40pdf, so the folder is created before either one runs.
@@ -188,9 +189,10 @@ Public Class frmPccI40
                 Button1_Click(Nothing, Nothing)
             ElseIf s_0 = "2" Then
                 ' The service must be called before Button2_Click, because
-                ' SetJOSNDataGrid_CLSWork_T copies code1128 into the CODE392 column.
+                ' SetJOSNDataGrid_CLSWork_T copies code1128 into the CODE392 column. A failed call
+                ' returns Nothing after its message, and then no sheet is made.
                 code1128 = GetCODE128()
-                Button2_Click(Nothing, Nothing)
+                If code1128 IsNot Nothing Then Button2_Click(Nothing, Nothing)
             End If
             Me.Close()
         Catch ex As Exception
@@ -224,7 +226,7 @@ Public Class frmPccI40
             Report.Dispose()
             d = Nothing
             Me.Close()
-            Shell("explorer " & SystemPath & "\I40pdf\sampleSelfTest_I40.png", AppWinStyle.NormalFocus)
+            Shell("explorer """ & SystemPath & "\I40pdf\sampleSelfTest_I40.png""", AppWinStyle.NormalFocus)
         Catch ex As Exception
             MessageBox.Show(ex.ToString)
         End Try
@@ -295,13 +297,15 @@ Public Class frmPccI40
     End Sub
 
     ''' <summary>
-    ''' Only "Y" and "N" set sMO1. Any other value leaves the caller's previous value in place.
+    ''' "Y" and "N" set sMO1 to a box. Any other value clears it, so no mark is shown.
     ''' </summary>
     Private Sub Get_C(sMO As String, ByRef sMO1 As String)
         If sMO = "Y" Then
             sMO1 = "■"
         ElseIf sMO = "N" Then
             sMO1 = "□"
+        Else
+            sMO1 = ""
         End If
     End Sub
 
@@ -875,6 +879,7 @@ Public Class frmPccI40
         Do Until myReader.EndOfStream = True
             s_all = s_all + myReader.ReadLine()
         Loop
+        myReader.Close()
         Dim s_MO1, s_MO2, s_MO3 As String
         s_MO1 = ""
         s_MO2 = ""
@@ -980,9 +985,8 @@ Public Class frmPccI40
         fsetSclData.FCODE_R9_NN = ""
 
 
-        ' Get_C leaves s_MO1 unchanged unless the value is "Y" or "N", and s_MO1 is shared across
-        ' all these calls. A missing or other C_ value therefore repeats the previous mark: after
-        ' L_10 that is "V" or "", and after C_1 "Y" a missing C_2 also gets "■".
+        ' s_MO1 is shared across all these calls, but Get_C sets it every time, so a missing or
+        ' other C_ value gives no mark rather than the previous one.
         Get_C(jsonRoot("C_1"), s_MO1)
         ' The mark is put in front of the label. For example, C_1 = "Y" gives "■拆除執照", which is 5
         ' characters and well under the column's MaxLength of 20.
@@ -1011,8 +1015,8 @@ Public Class frmPccI40
         fsetSclData.FCONT_NAME = jsonRoot("CONT_NAME")
         fsetSclData.FBMSBASE_LICLINK_1 = jsonRoot("BMSBASE_LICLINK_1")
 
-        ' code1128 is set only by Form1_Load in mode "2". If Button2 is clicked by hand, or the
-        ' service call failed, it is Nothing here.
+        ' code1128 is set only by Form1_Load in mode "2". If Button2 is clicked by hand, it is
+        ' Nothing here.
         fsetSclData.FCODE39_1 = code1128
 
         ' Values are matched to columns by position, so this order must follow
@@ -1058,11 +1062,13 @@ Public Class frmPccI40
             Do Until myReader.EndOfStream = True
                 s_all = s_all + myReader.ReadLine()
             Loop
+            myReader.Close()
             Dim client As New System.Net.WebClient()
             'datatext為整串Base64
             'arccheck為 *3 Left  '*所代表的字
             Dim myUrl As String = "http://building.tycg.gov.tw/docupload/docimp?index_key=" & s_3 & "&datatext=" & System.Web.HttpUtility.UrlEncode(s_all) & "&arccheck=" & s_4
             Dim Bytes() As Byte = client.DownloadData(myUrl)
+            client.Dispose()
             ' The whole response body is used with no trimming. It ends up in CODE392, whose
             ' MaxLength is 20, so a longer reply makes Rows.Add throw.
             Dim Code39 As String = Encoding.GetEncoding("UTF-8").GetString(Bytes, 0, Bytes.Length)

@@ -211,8 +211,10 @@ Public Class frmPccI80
             report1.Export(converter, SystemPath & "\i80print\renovation_i80_" & strType & ".png")
 
             Try
-                ' Rename raises if the .0.png from an earlier run still exists. It is caught here
-                ' so the report is still disposed and the form closes.
+                ' The .0.png of an earlier run is deleted first because Rename fails when the target
+                ' exists. Any other failure is caught here so the report is still disposed and the
+                ' form closes.
+                IO.File.Delete(SystemPath & "\i80print\renovation_i80_" & strType & ".0.png")
                 Rename(SystemPath & "\i80print\renovation_i80_" & strType & ".png", SystemPath & "\i80print\renovation_i80_" & strType & ".0.png")
 
             Catch ex As Exception
@@ -1059,6 +1061,7 @@ Public Class frmPccI80
             connection0.Close()
             sqlDA.Dispose()
         Catch ex As Exception
+            connection0.Close()
             System.Windows.Forms.MessageBox.Show(ex.Message.ToString)
         End Try
         Return S_CODE_DESC
@@ -1846,12 +1849,13 @@ Public Class frmPccI80
             converter.Resolution = 250
             If strType.Equals("I40_17") Then 'I40附表17
                 report1.Export(converter, SystemPath & "\i80print\renovation_I40_17.png")
-                ' Rename raises if the .0.png already exists. The outer handler then shows the
-                ' message, and the form is not closed.
+                ' The old output is deleted first because Rename fails when the target exists.
+                IO.File.Delete(SystemPath & "\i80print\renovation_I40_17.0.png")
                 Rename(SystemPath & "\i80print\renovation_I40_17.png", SystemPath & "\i80print\renovation_I40_17.0.png")
 
             Else  'I40附表18
                 report1.Export(converter, SystemPath & "\i80print\renovation_I40_18.png")
+                IO.File.Delete(SystemPath & "\i80print\renovation_I40_18.0.png")
                 Rename(SystemPath & "\i80print\renovation_I40_18.png", SystemPath & "\i80print\renovation_I40_18.0.png")
             End If
 
@@ -2617,6 +2621,7 @@ Public Class frmPccI80
 
             report1.Export(converter, SystemPath & "\i80print\sampleSelfTest_I802.png")
 
+            IO.File.Delete(SystemPath & "\i80print\sampleSelfTest_I802.0.png")
             Rename(SystemPath & "\i80print\sampleSelfTest_I802.png", SystemPath & "\i80print\sampleSelfTest_I802.0.png")
 
             report1.Dispose()

@@ -19,11 +19,18 @@ Public Class DatabaseReportTests
     <InlineData("I40_17", "renovation_I40_17.0.png")>
     <InlineData("I40_18", "renovation_I40_18.0.png")>
     Public Sub TheReportImageIsWrittenAndTheFormEnds(ByVal type As String, ByVal image As String)
-        File.Delete(Path.Combine(ProgramDir, "i80print", image))
+        Dim output = Path.Combine(ProgramDir, "i80print", image)
+        File.Delete(output)
         Dim run = RunProgram(60, "INDEX_KEY=K1", "TYPE=" & type, "YYYMMDD=1071228", "NO1=北", "NO2=123")
         Assert.True(run.Ended, run.Output)
         Assert.Equal(0, run.Dialogs)
-        Assert.True(File.Exists(Path.Combine(ProgramDir, "i80print", image)))
+        Assert.True(File.Exists(output))
+        ' A repeat run replaces the image the run before left.
+        File.SetLastWriteTime(output, New DateTime(2000, 1, 1))
+        run = RunProgram(60, "INDEX_KEY=K1", "TYPE=" & type)
+        Assert.True(run.Ended, run.Output)
+        Assert.Equal(0, run.Dialogs)
+        Assert.True(File.GetLastWriteTime(output).Year > 2000)
     End Sub
 
     <Fact>
@@ -83,6 +90,12 @@ Public Class DatabaseReportTests
             Dim base = form.PrintWorkBMSBASE_I40_17().Rows(0)
             Assert.Equal("B-1娛樂場所    D-2文教設施", base("USE_CATEGORY_CODE1_DESC"))
             Assert.Equal({"鋼筋混凝土造      鋼骨造", "", "鋼骨造"}, {base("BUILDING_KIND1_DESC"), base("BUILDING_KIND2_DESC"), base("BUILDING_KIND3_DESC")})
+        End Using
+        ' A lookup whose query fails (K5's zip holds a stray quote) shows its error; the lookups after it still answer.
+        Using broken = NewForm("K5")
+            Dim row As DataRow = Nothing
+            Assert.Equal(1, AnswerDialogs(Sub() row = broken.PrintWork().Rows(0)))
+            Assert.Equal({"", "臺北市大同區"}, {row("APPL_ZIP_DESC"), row("COM_ZIP_DESC")})
         End Using
     End Sub
 

@@ -83,17 +83,17 @@ Public Class ReviewSheetTests
     <InlineData("I30", "sampleSelfTest_i30_D.txt")>
     <InlineData("I40", "sampleSelfTest_I40_D.txt")>
     Public Sub MarksFollowTheAnswers(ByVal form As String, ByVal dataFile As String)
-        Using sheetForm = FormReading(form, dataFile, Encode(DataJson("L_2=N", "L_3=y", "L_4=-", "C_2=N", "C_3=?", "C_5=", "Check_YN=N")))
+        Using sheetForm = FormReading(form, dataFile, Encode(DataJson("L_2=N", "L_3=y", "L_4=-", "C_2=N", "C_3=?", "C_5=", "Check_YN=-")))
             Dim row = PrintReviewTable(sheetForm).Rows(0)
             ' Y, N and anything else, a missing key too, put the V in the _Y, _N and _NN columns.
             Assert.Equal({"V", "", ""}, {row("CODE_L1_Y"), row("CODE_L1_N"), row("CODE_L1_NN")})
             Assert.Equal({"", "V", ""}, {row("CODE_L2_Y"), row("CODE_L2_N"), row("CODE_L2_NN")})
             Assert.Equal({"", "", "V"}, {row("CODE_L3_Y"), row("CODE_L3_N"), row("CODE_L3_NN")})
             Assert.Equal({"", "", "V"}, {row("CODE_L4_Y"), row("CODE_L4_N"), row("CODE_L4_NN")})
-            ' Y and N give ■ and □; any other value keeps the mark before it.
-            Assert.Equal({"■拆除執照", "□室內裝修", "□變更使用者", "■變更起造人", "■山坡地雜項執照"},
+            ' Y and N give ■ and □; any other value, a missing key too, no mark, not the mark before it.
+            Assert.Equal({"■拆除執照", "□室內裝修", "變更使用者", "■變更起造人", "山坡地雜項執照"},
                          {row("CODE_C1"), row("CODE_C2"), row("CODE_C3"), row("CODE_C4"), row("CODE_C5")})
-            Assert.Equal("□", row("CHECK_YN"))
+            Assert.Equal("", row("CHECK_YN"))
         End Using
     End Sub
 
@@ -112,7 +112,7 @@ Public Class ReviewSheetTests
     <Theory>
     <InlineData("I30", "sampleSelfTest_i30", "i30pdf/sampleSelfTest_i30.png")>
     <InlineData("I40", "sampleSelfTest_I40", "I40pdf/sampleSelfTest_I40.png")>
-    Public Sub WithTheServiceDownTheSheetIsMadeWithAnEmptyBarcode(ByVal form As String, ByVal input As String, ByVal image As String)
+    Public Sub WithTheServiceDownNoSheetIsMade(ByVal form As String, ByVal input As String, ByVal image As String)
         WorkbookTests.WriteInput(input & ".txt", "2/王大明/新北市板橋區/KEY" & form & "/A")
         WorkbookTests.WriteInput(input & "_D.txt", Encode(DataJson()))
         File.Delete(Path.Combine(ProgramDir, image))
@@ -121,7 +121,7 @@ Public Class ReviewSheetTests
         Dim dialogs As Integer
         Dim table = LoadForm(NewForm(form), dialogs)
         Assert.Equal(1, dialogs)
-        Assert.Equal("", table.Rows(0)("CODE392").ToString())
-        Assert.True(File.Exists(Path.Combine(ProgramDir, image)))
+        Assert.Null(table)
+        Assert.False(File.Exists(Path.Combine(ProgramDir, image)))
     End Sub
 End Class
