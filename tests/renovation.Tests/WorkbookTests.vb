@@ -1,9 +1,6 @@
 ''' <summary>The self-check workbooks: frmPccI30 and frmPccI40 in mode 1, frmPccI80 with TYPE=20181228A4.</summary>
 Public Class WorkbookTests
     Public Shared Sub WriteInput(ByVal name As String, ByVal content As String)
-        ' A form run in this process leaves its readers of these files open until they are collected.
-        GC.Collect()
-        GC.WaitForPendingFinalizers()
         File.WriteAllText(Path.Combine(ProgramDir, name), content, Text.Encoding.Default)
     End Sub
 
