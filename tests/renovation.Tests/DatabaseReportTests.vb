@@ -25,12 +25,7 @@ Public Class DatabaseReportTests
         Assert.True(run.Ended, run.Output)
         Assert.Equal(0, run.Dialogs)
         Assert.True(File.Exists(output))
-        ' A repeat run replaces the image the run before left.
-        File.SetLastWriteTime(output, New DateTime(2000, 1, 1))
-        run = RunProgram(60, "INDEX_KEY=K1", "TYPE=" & type)
-        Assert.True(run.Ended, run.Output)
-        Assert.Equal(0, run.Dialogs)
-        Assert.True(File.GetLastWriteTime(output).Year > 2000)
+        RepeatRunReplaces(output, "INDEX_KEY=K1", "TYPE=" & type)
     End Sub
 
     <Fact>

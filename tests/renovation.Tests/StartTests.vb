@@ -11,11 +11,6 @@ Public Class StartTests
             ' An A4 page at the forms' 250 dpi.
             Assert.Equal(2067, picture.Width)
         End Using
-        ' A repeat run replaces the image the run before left.
-        File.SetLastWriteTime(image, New DateTime(2000, 1, 1))
-        run = RunProgram(60, "INDEX_KEY=X", "TYPE=20181228A3")
-        Assert.True(run.Ended, run.Output)
-        Assert.Equal(0, run.Dialogs)
-        Assert.True(File.GetLastWriteTime(image).Year > 2000)
+        RepeatRunReplaces(image, "INDEX_KEY=X", "TYPE=20181228A3")
     End Sub
 End Class

@@ -51,6 +51,15 @@ Public Module TestSupport
         Return result
     End Function
 
+    ''' <summary>Runs ./run.sh ARGS again over the image an earlier run left, and asserts the run ends quietly and replaces it.</summary>
+    Public Sub RepeatRunReplaces(ByVal image As String, ParamArray args() As String)
+        File.SetLastWriteTime(image, New DateTime(2000, 1, 1))
+        Dim run = RunProgram(60, args)
+        Assert.True(run.Ended, run.Output)
+        Assert.Equal(0, run.Dialogs)
+        Assert.True(File.GetLastWriteTime(image).Year > 2000)
+    End Sub
+
     ''' <summary>Runs the action on this thread while another one answers the message boxes it shows.</summary>
     Public Function AnswerDialogs(ByVal action As Action) As Integer
         Dim answered As Integer = 0
