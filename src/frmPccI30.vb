@@ -191,7 +191,6 @@ Public Class frmPccI30
 
     End Sub
     Private Sub Button1_Click(sender As Object, e As EventArgs) Handles Button1.Click
-        Dim strFile As String = ""
         Dim stream As FileStream
         Dim workBook As HSSFWorkbook
         ' With no template the click ends silently, with no output file and no message.
@@ -229,8 +228,6 @@ Public Class frmPccI30
 
     Private Sub MergeSheetData(ByRef sheet As HSSFSheet, ByVal drData As DataRow)
 
-        Dim counter As Integer = 0
-
         ' Every cell of every row is tried against each column placeholder of the form
         ' "#FLD_<column>#". For example, "#FLD_起造人#" becomes s_1.
         For I As Integer = sheet.FirstRowNum To sheet.LastRowNum
@@ -249,7 +246,6 @@ Public Class frmPccI30
                         ' and leaves the cell as it is.
                         Dim s = dr.GetCell(J).StringCellValue
                         If s.Contains(sKey) Then
-                            counter += 1
                             dr.GetCell(J).SetCellValue(dr.GetCell(J).StringCellValue.Replace(sKey, CStr(drData(col.ColumnName))))
                             ' Leaves the column loop after the first replacement. A cell holding
                             ' two placeholders gets only the first one, in column order.
@@ -324,7 +320,6 @@ Public Class frmPccI30
 
 
             Dim Files As String = ""
-            Dim InputText As String = ""
             ' Encoding.Default is the system ANSI code page, not UTF-8, so the input file must be
             ' written in that encoding.
             Dim sr As New StreamReader(SystemPath & "\sampleSelfTest_i30.txt", System.Text.Encoding.Default)
@@ -874,7 +869,6 @@ Public Class frmPccI30
     End Sub
     Public Sub SetJOSNDataGrid_CLSWork_T(ByRef MyTable As DataTable)
         Dim Files As String = ""
-        Dim InputText As String = ""
         ' This is the same file that GetCODE128 sends. Lines are joined without breaks, so a
         ' Base64 body wrapped over several lines decodes as one string.
         Dim sr As New StreamReader(SystemPath & "\sampleSelfTest_i30_D.txt", System.Text.Encoding.Default)
@@ -1140,7 +1134,6 @@ Public Class frmPccI30
     ''' </summary>
     Private Function GetCODE128() As String
         Try
-            Dim InputText As String = ""
             Dim Files As String = ""
             Dim sr As New StreamReader(SystemPath & "\sampleSelfTest_i30_D.txt", System.Text.Encoding.Default)
 

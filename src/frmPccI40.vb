@@ -62,7 +62,6 @@ Public Class frmPccI40
     ''' drData. The row's values are inserted as strings.
     ''' </summary>
     Private Sub MergeSheetData(ByRef sheet As HSSFSheet, drData As DataRow)
-        Dim SNo As Integer = 0
         Dim sCellIsNothing As Boolean
         For rowNo As Integer = sheet.FirstRowNum To sheet.LastRowNum
             Dim rowTmp = CType(sheet.GetRow(rowNo), HSSFRow)
@@ -86,7 +85,6 @@ Public Class frmPccI40
                                 ' left as they are.
                                 Dim myfldName As String = rowTmp.GetCell(cellNo).StringCellValue
                                 If myfldName.Contains(fldName) Then
-                                    SNo = SNo + 1
                                     Dim cellValue As String
                                     cellValue = rowTmp.GetCell(cellNo).StringCellValue
                                     rowTmp.GetCell(cellNo).SetCellValue(cellValue.Replace(fldName, drData.Item(col.ColumnName)))
@@ -160,10 +158,9 @@ Public Class frmPccI40
         ' without waiting for user input.
         Me.Hide()
         Try
-            Dim s_all, s_JSON As String
+            Dim s_all As String
             Dim myReader As StreamReader
             s_all = ""
-            s_JSON = ""
             ' Encoding.Default is the system ANSI code page. Lines are joined with no separator,
             ' so a value broken across lines is rejoined directly.
             myReader = New StreamReader(SystemPath & "\sampleSelfTest_I40.txt", Encoding.Default)
@@ -244,8 +241,7 @@ Public Class frmPccI40
         If sText = "A===" Then
             GetBase64 = ""
         Else
-            Dim myString As String = sText
-            Dim myByte As Byte() = Convert.FromBase64String(myString)
+            Dim myByte As Byte() = Convert.FromBase64String(sText)
             Dim myText As String = Encoding.UTF8.GetString(myByte)
             GetBase64 = myText
         End If
@@ -871,10 +867,9 @@ Public Class frmPccI40
     Public Sub SetJOSNDataGrid_CLSWork_T(ByRef MyTable As DataTable)
 
         '---JSON轉成資料集
-        Dim s_all, s_JSON As String
+        Dim s_all As String
         Dim myReader As StreamReader
         s_all = ""
-        s_JSON = ""
         myReader = New StreamReader(SystemPath & "\sampleSelfTest_I40_D.txt", Encoding.Default)
         Do Until myReader.EndOfStream = True
             s_all = s_all + myReader.ReadLine()
@@ -1053,9 +1048,8 @@ Public Class frmPccI40
     Private Function GetCODE128() As String
         Try
             Dim myReader As StreamReader
-            Dim s_all, s_JSON As String
+            Dim s_all As String
             s_all = ""
-            s_JSON = ""
             ' This is the same file that SetJOSNDataGrid_CLSWork_T decodes. Here its raw Base64
             ' text is sent unchanged, with its lines joined.
             myReader = New StreamReader(SystemPath & "\sampleSelfTest_I40_D.txt", Encoding.Default)

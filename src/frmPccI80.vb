@@ -1040,12 +1040,10 @@ Public Class frmPccI80
     Public Function GetBLDCODE_DESC(s_sql_where As String)
         Dim S_CODE_DESC = ""
         Dim sqlDA As OleDbDataAdapter
-        Dim dataBLDCODE As DataSet
         Dim sSQL As String
 
         Try
             connection0.Open()
-            dataBLDCODE = New DataSet
             sSQL = "SELECT CODE_DESC FROM BLDCODE WHERE " & s_sql_where & ""
 
             If sSQL Is Nothing Then
@@ -1317,11 +1315,9 @@ Public Class frmPccI80
     ''' </summary>
     Public Sub GetBMSP02()
         Dim sqlDA2_1 As OleDbDataAdapter
-        Dim dataBMSP02 As DataSet
         Dim sSQL As String
         Try
             connection2.Open()
-            dataBMSP02 = New DataSet
             sSQL = "SELECT * FROM BMSP02 WHERE INDEX_KEY=? AND person_seq =1 "
 
 
@@ -1360,11 +1356,9 @@ Public Class frmPccI80
     End Sub
     Public Sub GetBMSLAN()
         Dim sqlDA3_1 As OleDbDataAdapter
-        Dim dataBMSLAN As DataSet
         Dim sSQL As String
         Try
             connection3.Open()
-            dataBMSLAN = New DataSet
             sSQL = "SELECT * FROM BMSLAN WHERE INDEX_KEY=? AND person_seq =1 "
             sqlDA3_1 = New OleDbDataAdapter(sSQL, connection3)
             sqlDA3_1.SelectCommand.Parameters.AddWithValue("@INDEX_KEY", strIndex_key.Trim)
@@ -1413,12 +1407,10 @@ Public Class frmPccI80
     End Function
     Public Sub GetBMSBASE()
         Dim sqlDA1_1 As OleDbDataAdapter
-        Dim dataBMSBASE As DataSet
         Dim sSQL As String
 
         Try
             connection1.Open()
-            dataBMSBASE = New DataSet
             sSQL = "SELECT * FROM BMSBASE WHERE INDEX_KEY=? "
             sqlDA1_1 = New OleDbDataAdapter(sSQL, connection1)
             sqlDA1_1.SelectCommand.Parameters.AddWithValue("@INDEX_KEY", strIndex_key.Trim)
@@ -2512,8 +2504,6 @@ Public Class frmPccI80
     ''' becomes "V".
     ''' </summary>
     Private Sub MergeSheetData(ByRef sheet As HSSFSheet, ByVal drData As DataRow)
-        Dim iCount As Integer = 0
-
         For j = sheet.FirstRowNum To sheet.LastRowNum
             Dim rowData = sheet.GetRow(j)
             If Not IsNothing(rowData) Then
@@ -2529,8 +2519,6 @@ Public Class frmPccI80
                                 ' Catch skips those cells without changing them.
                                 Dim CellValue = rowData.GetCell(i).StringCellValue
                                 If CellValue.Contains(sFieldCellValue) Then
-                                    iCount = iCount + 1
-
                                     Dim sOri As String = rowData.GetCell(i).StringCellValue
                                     rowData.GetCell(i).SetCellValue(sOri.Replace(sFieldCellValue, drData(col.ColumnName)))
 
