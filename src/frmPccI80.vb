@@ -2025,7 +2025,7 @@ Public Class frmPccI80
         Dim date1 As DateTime = DateTime.Now
         ' The year is shown in the Minguo calendar, which is the Gregorian year minus 1911. A run
         ' on 5 March 2019 gives "中  華  民  國  108 年 03 月 05 日".
-        Dim S_FNOW_DATE As String = "中  華  民  國  " & (CInt(date1.Year.ToString()) - 1911) & " 年 " & date1.Month.ToString().PadLeft(2, "0") & " 月 " & date1.Day.ToString().PadLeft(2, "0") & " 日"
+        Dim S_FNOW_DATE As String = "中  華  民  國  " & (date1.Year - 1911) & " 年 " & date1.Month.ToString().PadLeft(2, "0") & " 月 " & date1.Day.ToString().PadLeft(2, "0") & " 日"
 
         For Each row As System.Data.DataRow In dataBMSBASE.Tables(0).Rows
 
