@@ -6,7 +6,7 @@ Public Class Report
 
     ' FastReport's units: 96 to the inch.
     Private Const Units As Single = 96.0F
-    Private Const MmToUnits As Single = 96.0F / 25.4F
+    Private Const MmToUnits As Single = Units / 25.4F
     Private ReadOnly sources As New Dictionary(Of String, Data.DataSourceBase)(StringComparer.OrdinalIgnoreCase)
     Private frx As XmlDocument
     Private pages As New List(Of PreparedPage)
